@@ -887,7 +887,7 @@ Partial Public Class form_main
 
 #End Region
 
-    Private Function ProcessDirectoryRead(ByVal starting_cluster As UInt32) As Boolean
+    Private Function ProcessDirectoryRead(Optional ByVal starting_cluster As UInt32 = 0) As Boolean
 
         ' The cursor is reset before the result is checked, so a failed read returns with the
         ' default cursor.

@@ -385,7 +385,7 @@ Partial Public Class form_main
         'this sets the queue color, info, and buttons, then checks the queue for the directory to see if it has been added.
         'At the same time, it sets the checkboxes for the dir. For a new dir, it uses the defaults.
 
-        found = todo_list.FindIndex(AddressOf c)
+        found = todo_list.FindIndex(AddressOf DirPredicate)
         If found <> -1 Then
             'stored / up-to-date
             SetQueueStatus(2)
@@ -810,7 +810,7 @@ Partial Public Class form_main
 
         For i As Integer = 0 To num_current_entries - 1
             'we don't need to match the delete entries, those don't have an index.
-            If entry_list(i).Index <> todo_list(found).DirData(i).Index Then Return False
+            If entry_list(i).EntryIndex <> todo_list(found).DirData(i).EntryIndex Then Return False
         Next
 
         'if we got here, then we didn't find anything in the above 2 that didn't match
@@ -830,7 +830,7 @@ Partial Public Class form_main
     End Function
 
 
-    Private Sub form_main_Load(sender As Object, e As EventArgs)
+    Private Sub form_main_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         'necessary for minimize button to show.
         Me.FormBorderStyle = Windows.Forms.FormBorderStyle.Sizable
         ' Writing starts off on every launch, so ProcessDirectoryWrite only logs until the menu
@@ -862,7 +862,7 @@ Partial Public Class form_main
 
     End Sub
 
-    Private Sub form_main_Shown(sender As Object, e As EventArgs)
+    Private Sub form_main_Shown(sender As Object, e As EventArgs) Handles MyBase.Shown
         'put here because placement is global and also scaling can mess with this based on res.
 
         'This sets the minimumsize of the form if the window is restored from maximized

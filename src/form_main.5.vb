@@ -461,7 +461,7 @@ Partial Public Class form_main
         gridview_1.CurrentCell = gridview_1.Rows(row_to_select).Cells(0) 'force cursor to select_row:column_0
     End Sub
 
-    Private Sub AddToGridViewHeaderText(ByVal schema As Integer)
+    Private Sub AddToGridViewHeaderText(Optional ByVal schema As Integer = 0)
         'ref: sort_schema As Integer, 0='(Sequence)', 1='(Up <sort_cmda>', 2='(Down <sort_cmdb>)'
         sort_schema = schema
         Dim write_new_header_text As String

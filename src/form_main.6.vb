@@ -366,7 +366,7 @@ Private Function CreateListForSorting(ByVal currentnode As DirNode) As Integer
         Return 2
     End If
 
-    found = todo_list.FindIndex(AddressOf f)
+    found = todo_list.FindIndex(AddressOf DirPredicate)
 
     If found <> -1 Then
 
@@ -879,7 +879,7 @@ Private Function RecurseDirectoriesAdd(ByVal TodoListItemIndex As Integer) As Bo
             new_dl = New DirList
             CreateDirListEntryForRecurse(new_dl)
 
-            found = todo_list.FindIndex(AddressOf g)
+            found = todo_list.FindIndex(AddressOf DirPredicate)
 
             If found <> -1 Then
 
