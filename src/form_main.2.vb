@@ -402,7 +402,7 @@ Partial Public Class form_main
         Dim value As String = System.Text.Encoding.ASCII.GetString(testBuffer)
 
         ' Check FAT32 at 82
-        If (pbr_data_buffer(38) = &H28 Or pbr_data_buffer(38) = &H29) And _
+        If (pbr_data_buffer(66) = &H28 Or pbr_data_buffer(66) = &H29) And _
             (value = "FAT12   " Or value = "FAT16   " Or value = "FAT32   ") Then
 
             ' Set the FAT type in the app

@@ -1,8 +1,6 @@
 Imports System.Reflection
 Imports System.Threading
 
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 ''' <summary>
 ''' Runs the program's forms on one UI thread for all tests, as the program runs them on its own,
 ''' and answers the modal dialogs they open.

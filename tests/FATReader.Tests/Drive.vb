@@ -1,0 +1,92 @@
+Imports System.Diagnostics
+Imports System.IO
+
+''' <summary>
+''' FAT test images made with dosfstools and mtools, read back with mdir and fsck.fat, and opened
+''' in the program through the kernel32 stand-in.
+''' </summary>
+Public Module Drive
+
+    ''' <summary>
+    ''' Runs a shell command and returns what it printed; fails the test when it fails.
+    ''' </summary>
+    Public Function Sh(ByVal command As String) As String
+        Dim p As New Process()
+        p.StartInfo = New ProcessStartInfo("/bin/sh", "-c '" & command.Replace("'", "'\''") & "'") With {
+            .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}
+        p.StartInfo.EnvironmentVariables("MTOOLS_SKIP_CHECK") = "1"
+        p.Start()
+        Dim out = p.StandardOutput.ReadToEnd() & p.StandardError.ReadToEnd()
+        p.WaitForExit()
+        If p.ExitCode <> 0 Then Throw New Exception(command & " failed: " & out)
+        Return out
+    End Function
+
+    ''' <summary>
+    ''' A new image of the given FAT type with folders (8.3 LFN, real LFN), files, a hidden file, a
+    ''' volume label and deleted entries mixed among live ones, in root and in Docs.
+    ''' </summary>
+    Public Function MakeImage(ByVal fat As Integer) As String
+        Dim dir = Path.Combine(Path.GetTempPath(), "fatreader-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(dir)
+        Dim img = Path.Combine(dir, "fat" & fat & ".img")
+        Dim size = If(fat = 12, "1440", If(fat = 16, "16384 -s 4", "40960 -s 1"))
+        Sh("cd " & dir & " && mkfs.fat -C -F " & fat & " -n TESTVOL " & img & " " & size & " > /dev/null" &
+           " && for n in alpha.txt beta.txt gamma.txt delme.txt 'A Long File Name.txt' readme.txt old.txt; do echo $n > ""$n""; done" &
+           " && mmd -i " & img & " ::/Docs ::/Zeta '::/Long Folder Name' ::/Docs/Sub" &
+           " && mcopy -i " & img & " alpha.txt beta.txt delme.txt gamma.txt 'A Long File Name.txt' ::/" &
+           " && mcopy -i " & img & " old.txt readme.txt ::/Docs/" &
+           " && mdel -i " & img & " ::/delme.txt ::/Docs/old.txt && mattrib -i " & img & " +h ::/beta.txt")
+        Return img
+    End Function
+
+    ''' <summary>
+    ''' The entries of a folder in on-disk order, as mdir lists them (no dot entries, no volume
+    ''' label); folders end in "/".
+    ''' </summary>
+    Public Function Mdir(ByVal img As String, ByVal folder As String) As String()
+        Return Sh("mdir -a -b -i " & img & " '::" & folder & "'").Split({vbLf}, StringSplitOptions.RemoveEmptyEntries).
+            Select(Function(l) l.Substring(("::" & folder).TrimEnd("/"c).Length + 1)).ToArray()
+    End Function
+
+    ''' <summary>
+    ''' Opens image as drive letter E the way button_open_Click does once ValidateDrive has found
+    ''' a FAT drive there (Mono lists no drive letters).
+    ''' </summary>
+    Public Sub OpenImage(ByVal f As FAT_Reader.form_main, ByVal img As String)
+        Environment.SetEnvironmentVariable("FATREADER_DRIVE_E", img)
+        Run(Sub()
+                f.devicename = "E"
+                Assert.True(CBool(CallPrivate(f, "OpenDevice", "E")))
+                f.combobox.Enabled = False
+                Assert.True(CBool(CallPrivate(f, "LockDevice")))
+                CallPrivate(f, "Allow_Extended_DASD")
+                Assert.True(CBool(CallPrivate(f, "ReadSector", f.pbr_data_buffer)))
+                CallPrivate(f, "GetFatLayout")
+                f.textbox_1.Text = "E:\"
+                CallPrivate(f, "SetButtons", False, False, True, True)
+                Assert.True(CBool(CallPrivate(f, "ProcessDirectoryRead", 0UI)))
+                CallPrivate(f, "AddToGridViewHeaderText", 0)
+                CallPrivate(f, "SetLabelInfoTextAndShowBasedOnMode")
+            End Sub)
+    End Sub
+
+    ''' <summary>
+    ''' The grid's rows as "name|type".
+    ''' </summary>
+    Public Function Rows(ByVal f As FAT_Reader.form_main) As String()
+        Dim result As String() = Nothing
+        Run(Sub() result = f.gridview_1.Rows.Cast(Of DataGridViewRow)().
+                Select(Function(r) CStr(r.Cells(0).Value) & "|" & CStr(r.Cells(1).Value)).ToArray())
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' The grid's names as mdir writes them: no dot entries or volume label, folders with "/".
+    ''' </summary>
+    Public Function Listed(ByVal f As FAT_Reader.form_main) As String()
+        Return Rows(f).Where(Function(r) Not r.EndsWith("<Volume>") And Not r.StartsWith(".|") And Not r.StartsWith("..|")).
+            Select(Function(r) r.Split("|"c)(0) & If(r.EndsWith("<Directory>"), "/", "")).ToArray()
+    End Function
+
+End Module
