@@ -90,3 +90,57 @@ Public Module Drive
     End Function
 
 End Module
+
+''' <summary>
+''' The grid's mouse and key events, raised as a user's clicks and keys raise them.
+''' </summary>
+Public Module Grid
+
+    Public Function RowOf(ByVal f As FAT_Reader.form_main, ByVal name As String) As Integer
+        Return Array.FindIndex(Rows(f), Function(r) r.StartsWith(name & "|"))
+    End Function
+
+    Public Sub DoubleClick(ByVal f As FAT_Reader.form_main, ByVal row As Integer)
+        Raise(f, "OnCellMouseDoubleClick", New DataGridViewCellMouseEventArgs(0, row, 1, 1, New MouseEventArgs(MouseButtons.Left, 2, 1, 1, 0)))
+    End Sub
+
+    ''' <summary>
+    ''' Mono's grid raises no CellClick for a header click, so the handler gets the event that
+    ''' Windows raises.
+    ''' </summary>
+    Public Sub HeaderClick(ByVal f As FAT_Reader.form_main)
+        Run(Sub() CallPrivate(f, "GridView_1_CellClick", f.gridview_1, New DataGridViewCellEventArgs(0, -1)))
+    End Sub
+
+    Public Sub Drag(ByVal f As FAT_Reader.form_main, ByVal from_row As Integer, ByVal to_row As Integer)
+        Raise(f, "OnMouseDown", Mouse(f, from_row))
+        Raise(f, "OnMouseMove", Mouse(f, to_row))
+        Raise(f, "OnMouseUp", Mouse(f, to_row))
+    End Sub
+
+    Private Function Mouse(ByVal f As FAT_Reader.form_main, ByVal row As Integer) As MouseEventArgs
+        Dim r As System.Drawing.Rectangle
+        Run(Sub() r = f.gridview_1.GetRowDisplayRectangle(row, False))
+        Return New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + r.Height \ 2, 0)
+    End Function
+
+    ''' <summary>
+    ''' Mono's grid moves on Enter and the arrows even when KeyDown suppresses the key, so the
+    ''' handlers get the key events alone, as on Windows.
+    ''' </summary>
+    Public Sub Keys(ByVal f As FAT_Reader.form_main, ParamArray pressed() As System.Windows.Forms.Keys)
+        For Each k In pressed
+            Run(Sub() CallPrivate(f, "gridview_1_KeyDown", f.gridview_1, New KeyEventArgs(k)))
+            Run(Sub() CallPrivate(f, "gridview_1_KeyUp", f.gridview_1, New KeyEventArgs(k)))
+        Next
+    End Sub
+
+    Public Sub Click(ByVal box As CheckBox)
+        Run(Sub() CallPrivate(box, "OnClick", EventArgs.Empty))
+    End Sub
+
+    Private Sub Raise(ByVal f As FAT_Reader.form_main, ByVal method As String, ByVal e As EventArgs)
+        Run(Sub() CallPrivate(f.gridview_1, method, e))
+    End Sub
+
+End Module
