@@ -7,6 +7,8 @@ Imports System.IO
 ''' </summary>
 Public Module Drive
 
+    Private images_dir As String
+
     ''' <summary>
     ''' Runs a shell command and returns what it printed; fails the test when it fails.
     ''' </summary>
@@ -24,10 +26,15 @@ Public Module Drive
 
     ''' <summary>
     ''' A new image of the given FAT type with folders (8.3 LFN, real LFN), files, a hidden file, a
-    ''' volume label and deleted entries mixed among live ones, in root and in Docs.
+    ''' volume label and deleted entries mixed among live ones (root, Docs) or after them
+    ''' (Long Folder Name, whose 20 files take more than one cluster).
     ''' </summary>
     Public Function MakeImage(ByVal fat As Integer) As String
-        Dim dir = Path.Combine(Path.GetTempPath(), "fatreader-" & Guid.NewGuid().ToString("N"))
+        If images_dir Is Nothing Then ' the last run's images go
+            images_dir = Path.Combine(Path.GetTempPath(), "fatreader-tests")
+            Sh("rm -rf " & images_dir)
+        End If
+        Dim dir = Path.Combine(images_dir, Guid.NewGuid().ToString("N"))
         Directory.CreateDirectory(dir)
         Dim img = Path.Combine(dir, "fat" & fat & ".img")
         Dim size = If(fat = 12, "1440", If(fat = 16, "16384 -s 4", "40960 -s 1"))
@@ -36,7 +43,9 @@ Public Module Drive
            " && mmd -i " & img & " ::/Docs ::/Zeta '::/Long Folder Name' ::/Docs/Sub" &
            " && mcopy -i " & img & " alpha.txt beta.txt delme.txt gamma.txt 'A Long File Name.txt' ::/" &
            " && mcopy -i " & img & " old.txt readme.txt ::/Docs/" &
-           " && mdel -i " & img & " ::/delme.txt ::/Docs/old.txt && mattrib -i " & img & " +h ::/beta.txt")
+           " && for i in $(seq 10 29); do echo $i > f$i.txt; mcopy -i " & img & " f$i.txt '::/Long Folder Name/'; done" &
+           " && mcopy -i " & img & " old.txt '::/Long Folder Name/'" &
+           " && mdel -i " & img & " ::/delme.txt ::/Docs/old.txt '::/Long Folder Name/old.txt' && mattrib -i " & img & " +h ::/beta.txt")
         Return img
     End Function
 

@@ -1,8 +1,11 @@
 Public Class DriveTests
 
-    <Fact>
-    Public Sub NavigateIntoAFolderAndBack()
-        Dim img = MakeImage(16)
+    <Theory>
+    <InlineData(12)>
+    <InlineData(16)>
+    <InlineData(32)>
+    Public Sub NavigateIntoAFolderAndBack(ByVal fat As Integer)
+        Dim img = MakeImage(fat)
         Dim f = NewMain()
         OpenImage(f, img)
 
@@ -24,6 +27,9 @@ Public Class DriveTests
         DoubleClick(f, RowOf(f, ".."))
         Run(Sub() Assert.Equal("E:\", f.textbox_1.Text))
         Assert.Equal(Mdir(img, "/"), Listed(f), StringComparer.OrdinalIgnoreCase)
+
+        DoubleClick(f, RowOf(f, "Long Folder Name"))
+        Assert.Equal(Mdir(img, "/Long Folder Name/"), Listed(f), StringComparer.OrdinalIgnoreCase)
     End Sub
 
     <Fact>
@@ -93,9 +99,9 @@ Public Class DriveTests
         Drag(f, 3, 2) ' README.TXT above Sub
         Assert.Equal({".", "..", "README.TXT", "Sub"}, Rows(f).Select(Function(r) r.Split("|"c)(0)))
 
-        ' Enter, Enter picks up the current row; Up carries it
-        Run(Sub() f.gridview_1.CurrentCell = f.gridview_1.Rows(RowOf(f, "Sub")).Cells(0))
-        Keys(f, System.Windows.Forms.Keys.Return, System.Windows.Forms.Keys.Return, System.Windows.Forms.Keys.Up)
+        ' Enter, Enter on a file picks up the current row; Down carries it
+        Run(Sub() f.gridview_1.CurrentCell = f.gridview_1.Rows(RowOf(f, "README.TXT")).Cells(0))
+        Keys(f, System.Windows.Forms.Keys.Return, System.Windows.Forms.Keys.Return, System.Windows.Forms.Keys.Down)
         Assert.Equal(original, Rows(f))
     End Sub
 
