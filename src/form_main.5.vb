@@ -731,6 +731,8 @@ Partial Public Class form_main
                 lines_total = 0
                 lines_dirpath_valid = 0
                 is_commandline_list = True
+                ' The BOM is skipped here too, or the first line would not pass CheckIfPath.
+                If use_bom = True Then SR.BaseStream.Seek(3, SeekOrigin.Begin)
                 ' First pass counts all lines for the progress label. It also treats the file as a
                 ' DIR /S /B listing only if every non-empty line passes CheckIfPath.
                 While True
@@ -980,12 +982,12 @@ Partial Public Class form_main
 
         Dim add_message As String = ""
         If reserved_entries > 0 Then
-            add_message += ControlChars.NewLine + ControlChars.NewLine +
+            add_message += ControlChars.NewLine + ControlChars.NewLine &
                     reserved_entries & " directories ignored" + ControlChars.NewLine +
                     "(already in Queue or doubles)"
         End If
         If found_entry > 0 Then
-            add_message += ControlChars.NewLine + ControlChars.NewLine +
+            add_message += ControlChars.NewLine + ControlChars.NewLine &
                     found_entry & " directories not found" +
                     ControlChars.NewLine & "(wrong drive or wrong path specified)"
         End If

@@ -82,7 +82,7 @@ Public Class MenuTests
                                 about.f2_button_close.PerformClick()
                                 Return DialogResult.None
                             End Function)
-        Assert.Equal({"Copyright Info"}, shown)
+        Assert.Equal({"form_copyright"}, shown)
         Run(Sub() Assert.False(about.Visible))
     End Sub
 

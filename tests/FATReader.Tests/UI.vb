@@ -54,7 +54,7 @@ Public Module UI
     ''' <summary>
     ''' Runs action on the UI thread. Each modal dialog it opens is handed to answer, which must
     ''' close it; a MessageBox is given to answer as its text. Returns what each dialog showed:
-    ''' a MessageBox's text, or another dialog's title.
+    ''' a MessageBox's text, or another dialog's name.
     ''' </summary>
     Public Function Dialogs(ByVal action As Action, ByVal answer As Func(Of Form, String, DialogResult)) As List(Of String)
         Dim shown As New List(Of String)
@@ -66,7 +66,7 @@ Public Module UI
                                                If f.Visible AndAlso f.Modal AndAlso Not handled.Contains(f) Then
                                                    handled.Add(f)
                                                    Dim text As String = MessageText(f)
-                                                   shown.Add(If(text, f.Text))
+                                                   shown.Add(If(text, f.Name))
                                                    Dim r = answer(f, text)
                                                    If text IsNot Nothing Then f.DialogResult = r
                                                End If
@@ -88,6 +88,29 @@ Public Module UI
     ''' </summary>
     Public Function Messages(ByVal action As Action) As List(Of String)
         Return Dialogs(action, Function(f, text) DialogResult.OK)
+    End Function
+
+    ''' <summary>
+    ''' As Dialogs: a file dialog gets file typed into it and its Open or Save button pressed, the
+    ''' MessageBoxes get replies in turn (then OK), other dialogs are left to close themselves.
+    ''' </summary>
+    Public Function WithFile(ByVal action As Action, ByVal dialog As FileDialog, ByVal file As String, ParamArray replies() As DialogResult) As List(Of String)
+        Dim n As Integer = 0
+        Return Dialogs(action, Function(d, text)
+                                   If text IsNot Nothing Then
+                                       n += 1
+                                       Return If(n <= replies.Length, replies(n - 1), DialogResult.OK)
+                                   End If
+                                   If d Is FileDialogField(dialog, "form") Then
+                                       CType(FileDialogField(dialog, "fileNameComboBox"), ComboBox).Text = file
+                                       CType(FileDialogField(dialog, "openSaveButton"), Button).PerformClick()
+                                   End If
+                                   Return DialogResult.None
+                               End Function)
+    End Function
+
+    Private Function FileDialogField(ByVal dialog As FileDialog, ByVal name As String) As Object
+        Return GetType(FileDialog).GetField(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(dialog)
     End Function
 
     Private Function MessageText(ByVal f As Form) As String
