@@ -70,6 +70,7 @@ Public Class MenuTests
         Assert.Contains(lines, Function(l) l.StartsWith("Log Start: "))
         Assert.Contains(lines, Function(l) l.StartsWith("FAT Reader Version: "))
         Assert.StartsWith("Log End: ", lines.Last())
+        File.Delete(log)
     End Sub
 
     <Fact>

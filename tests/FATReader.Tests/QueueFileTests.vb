@@ -147,4 +147,33 @@ Public Class QueueFileTests
         Assert.Equal(saved, Queued(f))
     End Sub
 
+    <Fact>
+    Public Sub LoggingHoldsQueueFileStepsAndSectorDumps()
+        Dim img = MakeImage(12)
+        Dim f = NewMain()
+        Dim log = CStr(GetPrivate(f, "log_file"))
+        File.Delete(log)
+        Run(Sub()
+                f.mm_loglistloading.PerformClick()
+                f.mm_logsectorsread.PerformClick()
+                f.mm_logsectorswrite.PerformClick()
+                f.mm_begindebug.PerformClick()
+            End Sub)
+        OpenImage(f, img)
+        WithFile(Sub() f.mm_open_utf8.PerformClick(), f.ofd_main, QueueFile("E:\Docs", "   README.TXT"))
+        ' Mono leaves the main window disabled after a progress window that hides itself while
+        ' message boxes follow; Windows enables the owner again when ShowDialog returns.
+        Run(Sub() f.Enabled = True)
+        Messages(Sub() f.button_writetodrive.PerformClick())
+        Run(Sub() f.mm_enddebug.PerformClick())
+
+        Dim text = File.ReadAllText(log)
+        Assert.Contains("Reading Queue File - UTF-8", text)
+        Assert.Contains("New pathline: E:\Docs", text)
+        Assert.Contains("Match: README.TXT with README.TXT | ", text)
+        Assert.Contains("Data read:" & vbNewLine & "0000: 2E 20 20 20", text)
+        Assert.Contains("Data to write:" & vbNewLine & "0000: 2E 20 20 20", text)
+        File.Delete(log)
+    End Sub
+
 End Class
