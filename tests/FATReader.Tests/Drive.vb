@@ -91,6 +91,13 @@ Public Module Drive
     End Function
 
     ''' <summary>
+    ''' The grid's names, top to bottom.
+    ''' </summary>
+    Public Function Names(ByVal f As FAT_Reader.form_main) As String()
+        Return Rows(f).Select(Function(r) r.Split("|"c)(0)).ToArray()
+    End Function
+
+    ''' <summary>
     ''' The grid's names as mdir writes them: no dot entries or volume label, folders with "/".
     ''' </summary>
     Public Function Listed(ByVal f As FAT_Reader.form_main) As String()

@@ -59,10 +59,10 @@ Public Class DriveTests
 
         HeaderClick(f)
         Run(Sub() Assert.EndsWith("△", f.gridview_1.Columns(0).HeaderText))
-        Assert.Equal({".", "..", "README.TXT", "Sub"}, Rows(f).Select(Function(r) r.Split("|"c)(0)))
+        Assert.Equal({".", "..", "README.TXT", "Sub"}, Names(f))
         HeaderClick(f)
         Run(Sub() Assert.EndsWith("▽", f.gridview_1.Columns(0).HeaderText))
-        Assert.Equal({".", "..", "Sub", "README.TXT"}, Rows(f).Select(Function(r) r.Split("|"c)(0)))
+        Assert.Equal({".", "..", "Sub", "README.TXT"}, Names(f))
         HeaderClick(f)
         Run(Sub() Assert.Equal("Name", f.gridview_1.Columns(0).HeaderText))
         Assert.Equal(original, Rows(f))
@@ -76,12 +76,12 @@ Public Class DriveTests
         Run(Sub() f.mm_folders_first.PerformClick())
         HeaderClick(f)
         Assert.Equal({"TESTVOL", "Docs", "Long Folder Name", "Zeta", "A Long File Name.txt", "ALPHA.TXT", "BETA.TXT", "GAMMA.TXT"},
-                     Rows(f).Select(Function(r) r.Split("|"c)(0)))
+                     Names(f))
         Run(Sub() f.mm_files_first.PerformClick())
         Run(Sub() f.mm_no_sort_folders.PerformClick())
         HeaderClick(f)
         Assert.Equal({"TESTVOL", "GAMMA.TXT", "BETA.TXT", "ALPHA.TXT", "A Long File Name.txt", "Docs", "Zeta", "Long Folder Name"},
-                     Rows(f).Select(Function(r) r.Split("|"c)(0)))
+                     Names(f))
     End Sub
 
     <Fact>
@@ -97,7 +97,7 @@ Public Class DriveTests
 
         Assert.Equal({".", "..", "Sub", "README.TXT"}, original.Select(Function(r) r.Split("|"c)(0)))
         Drag(f, 3, 2) ' README.TXT above Sub
-        Assert.Equal({".", "..", "README.TXT", "Sub"}, Rows(f).Select(Function(r) r.Split("|"c)(0)))
+        Assert.Equal({".", "..", "README.TXT", "Sub"}, Names(f))
 
         ' Enter, Enter on a file picks up the current row; Down carries it
         Run(Sub() f.gridview_1.CurrentCell = f.gridview_1.Rows(RowOf(f, "README.TXT")).Cells(0))
