@@ -906,7 +906,7 @@ Partial Public Class form_main
 
         ' The result is converted to a whole number: 17 * 1.25 = 21.25 gives 21, and 17 * 1.5 =
         ' 25.5 rounds to even, giving 26.
-        gridview_1.RowTemplate.Height = 17 * grid_scaling
+        gridview_1.RowTemplate.Height = row_height * grid_scaling
 
         'can't add/delete rows like a spreadsheet
         gridview_1.AllowUserToAddRows = False

@@ -1074,6 +1074,8 @@ Partial Public Class form_main
         form_fixed.ShowInTaskbar = False
         ' Modal: this call does not return until form_fixed is closed.
         form_fixed.ShowDialog()
+        'Windows enables the owner again itself; Mono leaves it disabled after a dialog's Hide()
+        Me.Enabled = True
 
     End Sub
 

@@ -692,6 +692,8 @@ Private Sub mm_addsubdirs_Click(ByVal sender As System.Object, ByVal e As System
     recurse_status = RecurseStatus.NotStarted
     gridview_1.Focus()
     progress.ShowDialog()
+    'Windows enables the owner again itself; Mono leaves it disabled after a dialog's Hide()
+    Me.Enabled = True
 
 End Sub
 

@@ -71,7 +71,7 @@ Partial Public Class form_main
     Public Const FAT32_CL_DEFECT As UInt32 = &HFFFFFF7UI
 
     'designer sizes
-    Public Const row_height As Integer = 17
+    Public Const row_height As Integer = 18
     Public Const grid_width_init As Integer = 299
     Public Const cell_width_type As Integer = 66
 
@@ -376,6 +376,8 @@ Partial Public Class form_main
         dialog.Location = New Point(Me.Location.X + CInt(Me.Width / 2 - dialog.Width / 2), _
                                     Me.Location.Y + CInt(Me.Height / 2 - dialog.Height / 2))
         dialog.ShowDialog()
+        'Windows enables the owner again itself; Mono leaves it disabled after a dialog's Hide()
+        Me.Enabled = True
     End Sub
 
     Private Sub mm_activatewrite_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mm_activatewrite.Click

@@ -84,7 +84,7 @@ Public Class MenuTests
                                 Return DialogResult.None
                             End Function)
         Assert.Equal({"form_copyright"}, shown)
-        Run(Sub() Assert.False(about.Visible))
+        Run(Sub() Assert.True(Not about.Visible And f.Enabled))
     End Sub
 
     <Fact>
@@ -100,7 +100,7 @@ Public Class MenuTests
                     Return DialogResult.None
                 End Function)
         Assert.NotNull(swap)
-        Run(Sub() Assert.False(swap.Visible))
+        Run(Sub() Assert.True(Not swap.Visible And f.Enabled))
     End Sub
 
     <Fact>

@@ -56,6 +56,7 @@ Public Class QueueFileTests
                              "E:\Nowhere", "   x.txt", "", "F:\Docs", "   README.TXT")
         Dim shown = WithFile(Sub() f.mm_open_utf8.PerformClick(), f.ofd_main, file)
         Run(Sub() Assert.Equal("Processing line: 12 of 12", FAT_Reader.My.MyProject.Forms.form_fixed.f4_label_1.Text))
+        Run(Sub() Assert.True(f.Enabled))
         Assert.Equal("2 new directory entries added to queue" & vbNewLine & vbNewLine & "2 directories not found" & vbNewLine &
                      "(wrong drive or wrong path specified)", shown.Last())
         Dim q = Queued(f)
@@ -161,9 +162,6 @@ Public Class QueueFileTests
             End Sub)
         OpenImage(f, img)
         WithFile(Sub() f.mm_open_utf8.PerformClick(), f.ofd_main, QueueFile("E:\Docs", "   README.TXT"))
-        ' Mono leaves the main window disabled after a progress window that hides itself while
-        ' message boxes follow; Windows enables the owner again when ShowDialog returns.
-        Run(Sub() f.Enabled = True)
         Messages(Sub() f.button_writetodrive.PerformClick())
         Run(Sub() f.mm_enddebug.PerformClick())
 

@@ -42,7 +42,7 @@ Public Class RecurseTests
         Assert.StartsWith("E:\Long Folder Name:.,..,F10.TXT,F11.TXT", q(2))
         Assert.EndsWith("F29.TXT -del", q(2))
         Assert.Equal("E:\Zeta:.,..", q(3))
-        Run(Sub() Assert.Equal("E:\", f.textbox_1.Text))
+        Run(Sub() Assert.True(f.textbox_1.Text = "E:\" And f.Enabled))
 
         info = Recurse(f, AddressOf StartAndClose)
         Assert.Equal("Subdirectories added: 0" & vbCrLf & "Subdirectories updated: 4", info)
