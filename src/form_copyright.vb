@@ -51,6 +51,7 @@ Public Class form_copyright
             Else
                 form_main.label_ntres.Visible = False
             End If
+            lastkeys = ""
             Me.Hide()
         ElseIf lastkeys.Contains(hc_2) Then
             If form_main.mm_swap.Visible = False Then
@@ -58,6 +59,7 @@ Public Class form_copyright
             Else
                 form_main.mm_swap.Visible = False
             End If
+            lastkeys = ""
             Me.Hide()
         End If
 

@@ -527,6 +527,15 @@ Partial Public Class form_main
                     sectors_in_volume = BitConverter.ToUInt16(pbr_data_buffer, 19)
                 End If
 
+                ' Laid out as a labelled FAT12/16 boot record is, so no earlier volume's values remain
+                Dim root_directory_sectors As UInteger = Math.Ceiling((root_directory_entries * 32) / bytes_per_sector)
+
+                data_area_start = reserved_sectors + number_of_fats * sectors_per_fat + root_directory_sectors
+
+                If sectors_per_cluster > 0 Then
+                    cluster_count = 2 + ((sectors_in_volume - data_area_start) / sectors_per_cluster)
+                End If
+
                 ' Extract volume serial text
                 ' This may be a random 32bit value in any case
                 volume_serial = String.Format("{1:X4}-{0:X4}", BitConverter.ToUInt16(pbr_data_buffer, 39), BitConverter.ToUInt16(pbr_data_buffer, 41))

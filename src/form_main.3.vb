@@ -756,7 +756,7 @@ Partial Public Class form_main
                 'This will also move the cluster chain on FAT12/16 root directories
                 Select Case SetNextSectorOrCluster()
                     Case 1    'end of dir
-                        Exit For
+                        Exit Do
                     Case 3    'error
                         If num_sectors_written = 0 Then Return 2 Else Return 3
                 End Select

@@ -721,8 +721,8 @@ Partial Public Class form_main
             End If
         End If
 
-        Using SR As New StreamReader(ofd_main.FileName, encoding_to_use_final, False)
-            Try
+        Try
+            Using SR As New StreamReader(ofd_main.FileName, encoding_to_use_final, False)
 
                 Dim lines_total, lines_dirpath_valid As Integer
                 Dim ln_read As String
@@ -965,13 +965,13 @@ Partial Public Class form_main
                 Else
                     Debug_ReadQueue(End_Of_File, "", "", "")
                 End If
-            Catch ex As Exception
-                'Catch file not found, wrong format, whatever for the entire process
-                MessageBox.Show("Error reading Queue List file" + ControlChars.NewLine +
-                                ControlChars.NewLine + ex.ToString(), "Read Error",
-                                MessageBoxButtons.OK, MessageBoxIcon.Error)
-            End Try 'SR
-        End Using
+            End Using
+        Catch ex As Exception
+            'Catch file not found, wrong format, whatever for the entire process
+            MessageBox.Show("Error reading Queue List file" + ControlChars.NewLine +
+                            ControlChars.NewLine + ex.ToString(), "Read Error",
+                            MessageBoxButtons.OK, MessageBoxIcon.Error)
+        End Try 'SR
 
         'Post Processing
 
@@ -1035,8 +1035,8 @@ Partial Public Class form_main
     End Sub
 
     Public Function Check_If_BOM(ByRef filename As String) As Boolean
-        Using br As New BinaryReader(New StreamReader(filename).BaseStream)
-            Try
+        Try
+            Using br As New BinaryReader(New StreamReader(filename).BaseStream)
                 Dim BOM As Byte() = br.ReadBytes(3)
                 br.Close()
                 ' True only for the UTF-8 BOM EF BB BF. Files shorter than three bytes, and any
@@ -1046,11 +1046,11 @@ Partial Public Class form_main
                 Else
                     Return False
                 End If
-            Catch ex As Exception
-                'try to catch all problems as a "No-BOM"
-                Return False
-            End Try
-        End Using
+            End Using
+        Catch ex As Exception
+            'try to catch all problems as a "No-BOM"
+            Return False
+        End Try
     End Function
 
     Private Sub ShowProgressForm()

@@ -70,11 +70,11 @@ Private Sub mm_save_Click(ByVal sender As System.Object, ByVal e As System.Event
         Encoding_Temp = Encoding_OEM
     End If
 
-    ' Create a file to write to.
-    writer = File.Open(Output_File, FileMode.Create)
+    Try
+        ' Create a file to write to.
+        writer = File.Open(Output_File, FileMode.Create)
 
-    Using sw = New StreamWriter(writer, Encoding_Temp)
-        Try
+        Using sw = New StreamWriter(writer, Encoding_Temp)
             If File.Exists(Output_File) Then
 
                 For i = 0 To todo_list.Count - 1
@@ -111,11 +111,11 @@ Private Sub mm_save_Click(ByVal sender As System.Object, ByVal e As System.Event
             End If
 
 
-        Catch ex As Exception
-            MessageBox.Show("Error saving Queue List file" & vbCrLf & vbCrLf & ex.ToString, "Write Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
-        End Try
+        End Using
 
-    End Using
+    Catch ex As Exception
+        MessageBox.Show("Error saving Queue List file" & vbCrLf & vbCrLf & ex.ToString, "Write Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+    End Try
 
     gridview_1.Focus()
 

@@ -45,6 +45,9 @@ Public Class QueueFileTests
         WithFile(Sub() f.mm_save_ansi.PerformClick(), f.sfd_main, ansi)
         Assert.Equal({"E:\", "   TESTVOL", "   DOCS", "   ZETA", "   LONGFO~1", "   ALPHA.TXT", "   BETA.TXT", "   GAMMA.TXT", "   ALONGF~1.TXT", "",
                       "E:\Docs", "   SUB", "   README.TXT", ""}, File.ReadAllLines(ansi))
+
+        ' a folder where no file may be made
+        Assert.StartsWith("Error saving Queue List file", WithFile(Sub() f.mm_save_ansi.PerformClick(), f.sfd_main, "/proc/Queue.txt").Last())
     End Sub
 
     <Fact>
@@ -66,6 +69,12 @@ Public Class QueueFileTests
         ' loaded again: both folders are already queued
         shown = WithFile(Sub() f.mm_open_utf8.PerformClick(), f.ofd_main, file)
         Assert.StartsWith("0 new directory entries added to queue" & vbNewLine & vbNewLine & "2 directories ignored", shown.Last())
+        Assert.Equal(q, Queued(f))
+
+        ' a file that another program holds open
+        Using held = IO.File.Open(file, FileMode.Open, FileAccess.Read, FileShare.None)
+            Assert.Contains(WithFile(Sub() f.mm_open_utf8.PerformClick(), f.ofd_main, file), Function(m) m.StartsWith("Error reading Queue List file"))
+        End Using
         Assert.Equal(q, Queued(f))
     End Sub
 

@@ -65,6 +65,27 @@ Public Class WriteTests
     End Sub
 
     <Fact>
+    Public Sub AQueuedFolderWhoseChainEndsEarlyLetsTheNextOnesBeWritten()
+        Dim img = MakeImage(32)
+        Dim f = NewMain()
+        OpenImage(f, img)
+        DoubleClick(f, RowOf(f, "Long Folder Name"))
+        Run(Sub() f.button_addtoqueue.PerformClick())
+        DoubleClick(f, RowOf(f, ".."))
+        DoubleClick(f, RowOf(f, "Zeta"))
+        Run(Sub() f.button_addtoqueue.PerformClick())
+        ' the first folder's chain is cut to one cluster on the drive after it was queued
+        Dim fat_entry = BitConverter.ToUInt16(File.ReadAllBytes(img), 14) * 512 + f.todo_list(0).DirCluster * 4
+        Using s = File.Open(img, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
+            s.Position = fat_entry
+            s.Write(BitConverter.GetBytes(&HFFFFFFF), 0, 4)
+        End Using
+        Run(Sub() f.mm_activatewrite.PerformClick())
+        Dim shown = Messages(Sub() f.button_writetodrive.PerformClick())
+        Assert.Equal({"2 directories successfully" & vbNewLine & "written to drive"}, shown)
+    End Sub
+
+    <Fact>
     Public Sub NTResLabelClearsOrSetsTheCaseBits()
         Dim img = MakeImage(16)
         Dim f = NewMain()
