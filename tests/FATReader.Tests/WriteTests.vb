@@ -75,7 +75,7 @@ Public Class WriteTests
         DoubleClick(f, RowOf(f, "Zeta"))
         Run(Sub() f.button_addtoqueue.PerformClick())
         ' the first folder's chain is cut to one cluster on the drive after it was queued
-        Dim fat_entry = BitConverter.ToUInt16(File.ReadAllBytes(img), 14) * 512 + f.todo_list(0).DirCluster * 4
+        Dim fat_entry = f.reserved_sectors * f.bytes_per_sector + f.todo_list(0).DirCluster * 4
         Using s = File.Open(img, FileMode.Open, FileAccess.Write, FileShare.ReadWrite)
             s.Position = fat_entry
             s.Write(BitConverter.GetBytes(&HFFFFFFF), 0, 4)
