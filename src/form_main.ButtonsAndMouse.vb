@@ -371,7 +371,7 @@ Partial Public Class form_main
         Adjust_Grid_Height()
         entry_list.Clear()
         del_list.Clear()
-        sort_schema = 0
+        sort_schema = SortIndicator.None
         todo_list.Clear()
         found = -1
         SetQueueStatus(0)
@@ -500,7 +500,7 @@ Partial Public Class form_main
             ' minimum is 66 px = 13.2 %, so a type column at 10 % grows by 3.2 % and the name
             ' column shrinks by 3.2 %.
             grid_one_percent = g_use_w / 100D
-            g_w_mod = CInt(Math.Ceiling(66 * grid_scaling))
+            g_w_mod = CInt(Math.Ceiling(cell_width_type * grid_scaling))
 
             Dim type_width_percent As Decimal = g_w_mod / grid_one_percent
             If cell_width_type_percent < type_width_percent Then
@@ -571,7 +571,7 @@ Partial Public Class form_main
             cell_width_name_percent = gridview_1.Columns(0).Width / grid_one_percent
 
         ElseIf e.Column.Index = 1 Then 'type
-            Dim tmp_w As Integer = CInt(Math.Ceiling(66 * grid_scaling))
+            Dim tmp_w As Integer = CInt(Math.Ceiling(cell_width_type * grid_scaling))
             ' Same minimum type width as in form_main_SizeChanged, so a user drag cannot make it
             ' narrower than 66 * grid_scaling pixels.
             If gridview_1.Columns(1).Width < tmp_w Then gridview_1.Columns(1).Width = tmp_w

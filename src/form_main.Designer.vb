@@ -561,7 +561,7 @@ Partial Class form_main
         '
         'grid_timer
         '
-        Me.grid_timer.Interval = cell_width_type
+        Me.grid_timer.Interval = 66
         '
         'key_timer
         '

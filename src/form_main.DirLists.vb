@@ -31,7 +31,7 @@ Partial Public Class form_main
         Dim tmp_del_list As New List(Of Byte())
         Dim tmp_direntry As New DirEntry
         '0 = no deleted entries, 1 = deleted entries not mixed, 2 = deleted entries mixed
-        Dim tmp_del_mixed As Integer = 0
+        Dim tmp_del_mixed As Integer = DelIndicator.None
 
         Dim entry_index As Integer = 0
         Dim ci As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CurrentCulture
@@ -54,7 +54,7 @@ Partial Public Class form_main
                 ' Deleted entries are tested before the long-name check, so deleted long-name
                 ' parts also go to the deleted list and never join a name. The flag moves from 0
                 ' to 1 at the first deleted entry.
-                If tmp_del_mixed = 0 Then tmp_del_mixed = 1
+                If tmp_del_mixed = DelIndicator.None Then tmp_del_mixed = DelIndicator.NotMixed
 
             'are we on an LFN? If so, process. Otherwise, go to a normal process of a nonLFN or dot/root dir
             'Process for LFN is:  put the filename parts in the list, adjust flags, and (after checking for end of sector etc below), go back through the loop.
@@ -69,7 +69,7 @@ Partial Public Class form_main
 
                 ' The flag only becomes 2 when a live entry follows a deleted one. If all deleted
                 ' entries sit after the last live entry, it stays at 1.
-                If tmp_del_mixed = 1 Then tmp_del_mixed = 2
+                If tmp_del_mixed = DelIndicator.NotMixed Then tmp_del_mixed = DelIndicator.Mixed
 
 
                 'this is actually an issue for deleted files
@@ -417,13 +417,13 @@ Partial Public Class form_main
         ' nothing and only removal is offered. Otherwise exactly one of remove or move-to-end is
         ' checked.
         Select Case del_mixed
-            Case 0
+            Case DelIndicator.None
                 cbox_deleted_remove.Checked = False
                 cbox_deleted_toend.Checked = False
                 cbox_deleted_remove.Enabled = False
                 cbox_deleted_toend.Enabled = False
                 del_extra_text = ""
-            Case 1
+            Case DelIndicator.NotMixed
                 cbox_deleted_toend.Checked = False
                 cbox_deleted_remove.Enabled = True
                 cbox_deleted_toend.Enabled = False
@@ -562,7 +562,7 @@ Partial Public Class form_main
 
         'limit what options can be checked based on failibility
         'don't bother with removing deleted entries OR moving them to the end if they aren't there or aren't mixed
-        If del_mixed > 0 Then
+        If del_mixed <> DelIndicator.None Then
             ' Each option is stored only when the folder has something it applies to, matching how
             ' the check boxes are locked for a displayed folder.
             tmp_todo_entry.DelRemove = deleted_remove_recurse
@@ -625,14 +625,14 @@ Partial Public Class form_main
         ' Descending is the ascending order reversed. Any other sort_type leaves the list
         ' unchanged.
         Select Case sort_type
-            Case 1
+            Case SortIndicator.Ascending
                 'ascending
                 list_to_sort.Sort()
-            Case 2
+            Case SortIndicator.Descending
                 'descending
                 list_to_sort.Sort()
                 list_to_sort.Reverse()
-            Case 0
+            Case SortIndicator.None
                 'original index order
                 list_to_sort.Sort(DirEntry.IndexComparison)
         End Select

@@ -342,7 +342,7 @@ Partial Public Class form_main
             End If
             'this is the only change we need to make that does not happen in the ProcessDirectoryRead()
             'sub, so we do not have to call update gridcolumn headers by call to DoSorting
-            AddToGridViewHeaderText(0)
+            AddToGridViewHeaderText(SortIndicator.None)
 
             Return True
         End If
@@ -473,11 +473,11 @@ Partial Public Class form_main
         ' other than 0, 1 and 2 leave the header unchanged but are still stored.
         check_if_x = InStr(write_new_header_text, " ")
         If check_if_x > 0 Then write_new_header_text = write_new_header_text.Substring(0, check_if_x - 1)
-        If sort_schema = 1 Then
+        If sort_schema = SortIndicator.Ascending Then
             gridview_1.Columns(0).HeaderText = write_new_header_text + "    △"
-        ElseIf sort_schema = 2 Then
+        ElseIf sort_schema = SortIndicator.Descending Then
             gridview_1.Columns(0).HeaderText = write_new_header_text + "    ▽"
-        ElseIf sort_schema = 0 Then
+        ElseIf sort_schema = SortIndicator.None Then
             gridview_1.Columns(0).HeaderText = write_new_header_text + ""
         End If
     End Sub

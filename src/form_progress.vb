@@ -11,22 +11,22 @@ Public Class form_progress
 
     Private Sub Form_progress_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' The form is hidden only in states 0 and 3; e.Cancel is never set here.
-        If form_main.recurse_status = 0 Or form_main.recurse_status = 3 Then Me.Hide()
+        If form_main.recurse_status = form_main.RecurseStatus.NotStarted Or form_main.recurse_status = form_main.RecurseStatus.Stopped Then Me.Hide()
     End Sub
 
     Private Sub f3_button_1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles f3_button_1.Click
         ' recurse_status 0 starts the run, 1 is switched to 2, 2 ignores the click and 3 only
         ' hides the form.
         Select Case form_main.recurse_status
-            Case 0
+            Case form_main.RecurseStatus.NotStarted
                 form_main.mm_addsubdirs_continue()
                 Exit Sub
-            Case 1
-                form_main.recurse_status = 2
+            Case form_main.RecurseStatus.Checking
+                form_main.recurse_status = form_main.RecurseStatus.CancelPressed
                 Exit Sub
-            Case 2
+            Case form_main.RecurseStatus.CancelPressed
                 Exit Sub
-            Case 3
+            Case form_main.RecurseStatus.Stopped
                 Me.Hide()
                 Exit Sub
         End Select

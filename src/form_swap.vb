@@ -562,7 +562,8 @@ Partial Public Class form_swap
             ' Only disk numbers 0 to 15 are probed. A number that cannot be opened is skipped
             ' rather than reported.
             phys_drive_to_handle = form_main.CryptToString(form_main.physicaldrive_crypt) & CStr(driveno)
-            ph_handle = form_main.CreateFile(phys_drive_to_handle, &HC0000000, 3, IntPtr.Zero, 3, &H20000080, 0)
+            ph_handle = form_main.CreateFile(phys_drive_to_handle, form_main.GENERIC_READ + form_main.GENERIC_WRITE, _
+                form_main.FILE_SHARE_READ + form_main.FILE_SHARE_WRITE, IntPtr.Zero, form_main.OPEN_EXISTING, &H20000080, 0)
 
             If ph_handle <> form_main.INVALID_HANDLE_VALUE Then
                 '------------------------------------------------------------------------------
@@ -610,8 +611,8 @@ Partial Public Class form_swap
             Dim log_drive As String = "\\.\" & log_drive_to_handle & ":"
             Dim cbytesreturned_log As UInt32
             Dim log_drive_handle As IntPtr
-            log_drive_handle = form_main.CreateFile(log_drive, &HC0000000, 3, IntPtr.Zero, _
-                                                    3, &H20000080, 0)
+            log_drive_handle = form_main.CreateFile(log_drive, form_main.GENERIC_READ + form_main.GENERIC_WRITE, _
+                form_main.FILE_SHARE_READ + form_main.FILE_SHARE_WRITE, IntPtr.Zero, form_main.OPEN_EXISTING, &H20000080, 0)
             If log_drive_handle = form_main.INVALID_HANDLE_VALUE Then
                 Continue For
             End If
@@ -688,9 +689,9 @@ Partial Public Class form_swap
         f5_groupbox_1.Text = form_main.CryptToString(form_main.f5_groupbox_1_crypt) & phydrv_to_handle
 
         'HANDLE OPEN ÖFFNEN
-        t_handle = form_main.CreateFile(phydrv_to_handle, &HC0000000, _
-                                        3, _
-                                         IntPtr.Zero, 3, _
+        t_handle = form_main.CreateFile(phydrv_to_handle, form_main.GENERIC_READ + form_main.GENERIC_WRITE, _
+                                        form_main.FILE_SHARE_READ + form_main.FILE_SHARE_WRITE, _
+                                         IntPtr.Zero, form_main.OPEN_EXISTING, _
                         &H20000080, 0)
 
         ' After a successful load t_handle stays open so Save can write through it.
@@ -715,8 +716,8 @@ Partial Public Class form_swap
         ' Position at byte 0. The handle was opened with FILE_FLAG_NO_BUFFERING, so the read that
         ' follows must start on a sector boundary and cover whole sectors; 512 bytes is one sector
         ' on disks with 512-byte sectors.
-        setpointer_retval = form_main.SetFilePointer(t_handle, bytesadress, adress_high_bits, 0)
-        If setpointer_retval = &HFFFFFFFFUI Then
+        setpointer_retval = form_main.SetFilePointer(t_handle, bytesadress, adress_high_bits, form_main.FILE_BEGIN)
+        If setpointer_retval = form_main.INVALID_SET_FILE_POINTER Then
             my_message = form_main.CryptToString(form_main.setpointer_error_crypt)
             MessageBox.Show(my_message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
@@ -775,8 +776,8 @@ Partial Public Class form_swap
 
         ' The read in the load step moved the position to byte 512, so it has to go back to 0 or
         ' the write would land on the second sector.
-        low = form_main.SetFilePointer(t_handle, bytesadress, adress_high_bits, 0)
-        If low = &HFFFFFFFFUI Then
+        low = form_main.SetFilePointer(t_handle, bytesadress, adress_high_bits, form_main.FILE_BEGIN)
+        If low = form_main.INVALID_SET_FILE_POINTER Then
             Dim my_message As String
 
             my_message = form_main.CryptToString(form_main.setpointer_error_crypt)
