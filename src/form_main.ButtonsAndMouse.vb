@@ -415,7 +415,7 @@ Partial Public Class form_main
 
     End Sub
 
-    Private Sub button_writetodisk_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
+    Private Sub button_writetodrive_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) _
    Handles button_writetodrive.Click
 
         Dim dir_count As Integer
@@ -684,8 +684,7 @@ Partial Public Class form_main
                     ' crossing.
                     If newItem <> oldItem Then
                         If oldItem > -1 Then
-                            Dim tmp_obj As New Object
-                            tmp_obj = bs(oldItem)
+                            Dim tmp_obj As Object = bs(oldItem)
                             bs.RemoveAt(oldItem)
                             bs.Insert(newItem, tmp_obj)
 
@@ -720,8 +719,7 @@ Partial Public Class form_main
         ' "firstiteminkolumnheadersize" might change when sorting mode changes ...
         ' -> better do a recalc ?!?
         If (oldItem = l) AndAlso (oldItem < gridview_1.RowCount - 1) Then
-            Dim tmp_obj As New Object
-            tmp_obj = bs(oldItem)
+            Dim tmp_obj As Object = bs(oldItem)
             ' the next line triggers firing CellClick event, but only once, I don't know why ...
             bs.RemoveAt(oldItem)
             ' Inserted one past the last visible row; scrolling by one below brings it back into
@@ -736,8 +734,7 @@ Partial Public Class form_main
             gridview_1.FirstDisplayedScrollingRowIndex = i - 1
 
         ElseIf (oldItem = i) AndAlso (i > 0) Then
-            Dim tmp_obj As New Object
-            tmp_obj = bs(oldItem)
+            Dim tmp_obj As Object = bs(oldItem)
             bs.RemoveAt(oldItem)
             bs.Insert(i - 1, tmp_obj)
 
@@ -845,8 +842,7 @@ Partial Public Class form_main
 
         If oldItem_Key_tmp <> oldItem_Key Then
             If oldItem_Key > -1 Then
-                Dim tmp_obj As New Object
-                tmp_obj = bs(oldItem_Key)
+                Dim tmp_obj As Object = bs(oldItem_Key)
                 bs.RemoveAt(oldItem_Key)
                 bs.Insert(oldItem_Key_tmp, tmp_obj)
 

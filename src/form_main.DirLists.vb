@@ -194,7 +194,7 @@ Partial Public Class form_main
         ' node_list is cleared before reading, so after a later read failure it holds only the
         ' directories found up to that point.
         node_list.Clear()
-        Dim tmp_direntry As New DirNode
+        Dim tmp_dirnode As New DirNode
         Dim temp_LFN_data As New List(Of Byte())
         Dim current_byte_offset As Integer = 0
 
@@ -239,7 +239,7 @@ Partial Public Class form_main
                     'don't do the dots
                     If tmp_shortname <> "." And tmp_shortname <> ".." Then
 
-                        tmp_direntry.ShortName = tmp_shortname
+                        tmp_dirnode.ShortName = tmp_shortname
 
                         Dim tmp_lfname As String = ""
                         'If this is a LFN, then we need to get the file name from the LFN array, NOT the shortname
@@ -258,7 +258,7 @@ Partial Public Class form_main
 
                         End If
 
-                        tmp_direntry.LongName = tmp_lfname
+                        tmp_dirnode.LongName = tmp_lfname
 
                         'build the UInt32 first cluster from the low word (26-27) and, on FAT32, the high word (20-21)
                         Dim cluster_bytes(3) As Byte
@@ -276,17 +276,17 @@ Partial Public Class form_main
                             cluster_bytes(3) = 0
                         End If
 
-                        tmp_direntry.FirstCluster = BitConverter.ToUInt32(cluster_bytes, 0)
+                        tmp_dirnode.FirstCluster = BitConverter.ToUInt32(cluster_bytes, 0)
 
-                        node_list.Add(tmp_direntry)
+                        node_list.Add(tmp_dirnode)
                     End If
 
                 End If
 
-                'reset to create a new DirEntry
-                tmp_direntry = New DirNode
+                'reset to create a new DirNode
+                tmp_dirnode = New DirNode
 
-                'create a new LFN and reset the index count. Need to clear the buffer for the DirEntry.
+                'create a new LFN and reset the index count. Need to clear the buffer for the DirNode.
                 temp_LFN_data.Clear()
 
             End If
@@ -821,11 +821,11 @@ Partial Public Class form_main
     ''' Copies number_of_bytes bytes into a new array. The range must lie inside source_array.
     ''' </summary>
     Private Function ArrayPart(ByRef source_array As Byte(), ByVal start_of_data As Integer, ByVal number_of_bytes As Integer) As Byte()
-        Dim output_arrary(number_of_bytes - 1) As Byte
+        Dim output_array(number_of_bytes - 1) As Byte
         For i As Integer = 0 To number_of_bytes - 1
-            output_arrary(i) = source_array(start_of_data + i)
+            output_array(i) = source_array(start_of_data + i)
         Next
-        Return output_arrary
+        Return output_array
 
     End Function
 

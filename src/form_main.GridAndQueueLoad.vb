@@ -667,7 +667,7 @@ Partial Public Class form_main
         'how many are removed as real entries for the MessageBox
         Dim del_mixed_backup, found_entry As Integer
         Dim lfn_remove_long_count, commands_ignored As Integer
-        Dim encoding_ansi, encoding_utf8, encoding_to_use_final As Encoding
+        Dim encoding_ansi, encoding_to_use_final As Encoding
         Dim culture_info As CultureInfo
         Dim ansinfo As TextInfo
         Dim current_dirnode As DirNode
@@ -696,7 +696,6 @@ Partial Public Class form_main
         ' The ANSI choice uses the current culture's OEM code page, so the same file can decode
         ' differently on another machine.
         encoding_ansi = Encoding.GetEncoding(ansinfo.OEMCodePage)
-        encoding_utf8 = System.Text.Encoding.Unicode
 
         Dim encoding_utf8_no_bom As New UTF8Encoding(False)
 

@@ -36,7 +36,7 @@ Partial Public Class form_main
 Private Sub mm_save_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles mm_save_utf8.Click, mm_save_ansi.Click
     Dim writer As FileStream
     Dim Output_File As String
-    Dim Encoding_OEM, Encoding_Unicode As Encoding
+    Dim Encoding_OEM As Encoding
     Dim Encoding_UTF8 As UTF8Encoding
     Dim Encoding_Temp As Encoding
     Dim i, j As Integer
@@ -62,7 +62,6 @@ Private Sub mm_save_Click(ByVal sender As System.Object, ByVal e As System.Event
 
     Output_File = sfd_main.FileName
     Encoding_OEM = Encoding.GetEncoding(CultureInfo.CurrentCulture.TextInfo.OEMCodePage)
-    Encoding_Unicode = Encoding.Unicode
     Encoding_UTF8 = New UTF8Encoding(False)
     If sender Is mm_save_utf8 Then
         Encoding_Temp = Encoding_UTF8
@@ -733,12 +732,12 @@ Public Sub mm_addsubdirs_continue()
     progress.s3_cbox_lfn_remove_long.Enabled = False
 
     Dim base_dl_new As New DirList
-    Dim todo_list_count_adj As Integer
+    Dim del_mixed_backup As Integer
 
     ' base_dl_new is a snapshot of the current directory taken before recursion changes
     ' entry_list. It is restored together with del_mixed at stop_recurse.
     CreateDirListEntry(base_dl_new)
-    todo_list_count_adj = del_mixed
+    del_mixed_backup = del_mixed
 
     Dim new_dl As New DirList
 
@@ -809,7 +808,7 @@ stop_recurse:
     'resort todo_dirlist to replace in proper position in list
     todo_list.Sort()
     'restore sorting
-    RestoreDirData(base_dl_new, todo_list_count_adj)
+    RestoreDirData(base_dl_new, del_mixed_backup)
     RestoreDirSettings()
 
 

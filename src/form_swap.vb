@@ -214,8 +214,7 @@ Partial Public Class form_swap
             If (selected <> oldItem And oldItem > -1) Then
                 ' Moving the row object itself carries its Tag along, and the save step reads that
                 ' Tag.
-                Dim SourceRow As New DataGridViewRow
-                SourceRow = f5_gridview_1.Rows(oldItem)
+                Dim SourceRow As DataGridViewRow = f5_gridview_1.Rows(oldItem)
                 f5_gridview_1.Rows.RemoveAt(oldItem)
                 f5_gridview_1.Rows.Insert(selected, SourceRow)
                 oldItem = selected
@@ -250,8 +249,7 @@ Partial Public Class form_swap
             Dim selected As Integer = rowind
             Dim scrolledRow As Integer = f5_gridview_1.FirstDisplayedScrollingRowIndex
             If (selected <> oldItem_Key And oldItem_Key > -1) Then
-                Dim SourceRow As New DataGridViewRow
-                SourceRow = f5_gridview_1.Rows(oldItem_Key)
+                Dim SourceRow As DataGridViewRow = f5_gridview_1.Rows(oldItem_Key)
                 f5_gridview_1.Rows.RemoveAt(oldItem_Key)
                 f5_gridview_1.Rows.Insert(selected, SourceRow)
                 oldItem_Key = selected
@@ -605,7 +603,7 @@ Partial Public Class form_swap
         '                           LOGICAL DRIVES ABFRAGEN
         '------------------------------------------------------------------------------
         For driveno = 0 To 25
-            Dim dragaddress As UInt32
+            Dim disk_number As UInt32
             ' Chr(65 + driveno) gives "A" to "Z".
             Dim log_drive_to_handle As String = CStr(Chr(65 + driveno))
             Dim log_drive As String = "\\.\" & log_drive_to_handle & ":"
@@ -625,10 +623,10 @@ Partial Public Class form_swap
                 ' In the VOLUME_DISK_EXTENTS result the first extent's DiskNumber sits at offset
                 ' 8. A volume spread over several disks is therefore listed only under the first
                 ' one, and if the call fails the letter is not shown at all.
-                dragaddress = BitConverter.ToUInt32(chandleinfo_buf_log, 8)
+                disk_number = BitConverter.ToUInt32(chandleinfo_buf_log, 8)
                 ' Match by disk number, not by list index, because drive numbers that could not be
                 ' opened are skipped and the list can have gaps.
-                Dim did As Integer = phys_drive_list.FindIndex(Function(pd As PhysicalDrive) pd.PhysDriveNumber = dragaddress)
+                Dim did As Integer = phys_drive_list.FindIndex(Function(pd As PhysicalDrive) pd.PhysDriveNumber = disk_number)
                 If did > -1 Then
                     phys_drive_list.Item(did).PhysDriveLetters.Add(log_drive_to_handle & ":")
                 End If
@@ -646,7 +644,7 @@ Partial Public Class form_swap
             ' ComboAndButtonsInit has already disabled the save button.
             f5_combobox.DataSource = phys_drive_list
             f5_combobox.DisplayMember = "PD_Name"
-            DirectCast(f5_combobox, ComboBox).SelectedIndex = 0
+            f5_combobox.SelectedIndex = 0
             f5_button_loadtable.Enabled = True
             f5_button_savetable.Enabled = False
             SetComboBoxToolTip()
