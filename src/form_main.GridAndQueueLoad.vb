@@ -665,7 +665,7 @@ Partial Public Class form_main
         Dim count_entries_added, lines_read, reserved_entries As Integer
         'make this backup of entries going into mixed limbo, to know
         'how many are removed as real entries for the MessageBox
-        Dim del_mixed_backup, found_entry As Integer
+        Dim del_mixed_backup, not_found_count As Integer
         Dim lfn_remove_long_count, commands_ignored As Integer
         Dim encoding_ansi, encoding_to_use_final As Encoding
         Dim culture_info As CultureInfo
@@ -682,7 +682,7 @@ Partial Public Class form_main
         lines_read = 0
         count_entries_added = 0
         reserved_entries = 0
-        found_entry = 0
+        not_found_count = 0
         lfn_remove_long_count = 0
         commands_ignored = 0
         dirlist_backup = New DirList
@@ -893,9 +893,9 @@ Partial Public Class form_main
                                 reserved_entries += 1
                             End If
                         Else
-                            ' found_entry counts path lines FindSubDirInNodes could not resolve.
+                            ' not_found_count counts path lines FindSubDirInNodes could not resolve.
                             ' It feeds the "directories not found" message.
-                            found_entry += 1
+                            not_found_count += 1
                         End If
                     Else
                         ' Names that follow a path are skipped when that path was not resolved
@@ -985,9 +985,9 @@ Partial Public Class form_main
                     reserved_entries & " directories ignored" + ControlChars.NewLine +
                     "(already in Queue or doubles)"
         End If
-        If found_entry > 0 Then
+        If not_found_count > 0 Then
             add_message += ControlChars.NewLine + ControlChars.NewLine &
-                    found_entry & " directories not found" +
+                    not_found_count & " directories not found" +
                     ControlChars.NewLine & "(wrong drive or wrong path specified)"
         End If
 

@@ -706,7 +706,7 @@ Public Sub mm_addsubdirs_continue()
     Dim temp As DirNode
     Dim highest_node_index As Integer
 
-    Dim d As Integer
+    Dim folder_count As Integer
 
 
     'get stuff from form
@@ -761,8 +761,8 @@ Public Sub mm_addsubdirs_continue()
     Dim res As Boolean
     temp = New DirNode
     temp.FirstCluster = dir_first_cluster
-    d = 0
-    res = RecurseNodesCount(temp, d)
+    folder_count = 0
+    res = RecurseNodesCount(temp, folder_count)
 
     'restoring original index
     dir_first_cluster = todo_list(highest_node_index).DirCluster
@@ -783,7 +783,7 @@ Public Sub mm_addsubdirs_continue()
 
     ' One step per subfolder during adding, plus the final step after the loop. With 40 subfolders
     ' the maximum is 41, and the bar reaches 100% only at the very end.
-    progress.f3_pbar_1.Maximum = d + 1
+    progress.f3_pbar_1.Maximum = folder_count + 1
 
     Me.Refresh()
     LogActions(D_Recurse_Add)
